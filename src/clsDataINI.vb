@@ -278,6 +278,50 @@ Public Class clsDataINI
         End Try
     End Function
     ''' <summary>
+    ''' Reads back what SaveInitialFile writes, after the same header checks that clsDataSite makes
+    ''' on a phone book. Returns False on any failure; a missing file shows no message of its own.
+    ''' </summary>
+    Public Function OpenInitialFile() As Boolean
+        Try
+            If Not My.Computer.FileSystem.FileExists(frmMain.PathInitialFile) Then Return False
+            If LoadFileXML(frmMain.PathInitialFile) = False Then Return False
+            If IsAvaliableTag("ZALDEDOR") = False Then Return False
+
+            Dim strArgu() As String = {"ZALDEDOR", "HeaderFile", "Product"}
+            If ReadTag(strArgu) <> Product Then Return False
+            If ReadTag(EditArr(strArgu, 2, "FileType")) <> "Initial" Then Return False
+            If Double.Parse(ReadTag(EditArr(strArgu, 2, "FileVersion")), System.Globalization.CultureInfo.InvariantCulture) > 1 Then Return False
+
+            strArgu = {"ZALDEDOR", "PhoneBook", "FilePath"}
+            PhoneBookPath = ReadTag(strArgu)
+            SiteUse = ReadTag(EditArr(strArgu, 2, "SiteUse"))
+
+            strArgu = {"ZALDEDOR", "PortCFG", "TypeCon"}
+            m_TypCon = [Enum].Parse(GetType(enmTypCon), ReadTag(strArgu))
+            m_Serial.TMOut = Integer.Parse(ReadTag(EditArr(strArgu, 2, "TMOut")))
+            m_USB.TMOut = m_Serial.TMOut
+            USBComm = ReadTag("ZALDEDOR", "PortCFG", "USB", "USBComm")
+            ReadPortConfig("USB", m_USB)
+            ReadPortConfig("SerialPort", m_Serial)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+    ''' <summary>
+    ''' Reads one port block of SaveInitialFile; the enum names there become the stored indexes.
+    ''' </summary>
+    Private Sub ReadPortConfig(ByVal strBlock As String, ByVal portCfg As clsPortConfig)
+        Dim strArgu() As String = {"ZALDEDOR", "PortCFG", strBlock, "isAutoBaudRate"}
+        portCfg.isAutoBaudRate = (ReadTag(strArgu) = "Enable")
+        portCfg.Comm = Byte.Parse(ReadTag(EditArr(strArgu, 3, "Comm")))
+        portCfg(clsPortConfig.enmMode.Direct) = [Enum].Parse(GetType(clsPortConfig.enmBaudRate), ReadTag(EditArr(strArgu, 3, "BaudRate")))
+        portCfg.DataBit(clsPortConfig.enmMode.Direct) = [Enum].Parse(GetType(clsPortConfig.enmDataLength), ReadTag(EditArr(strArgu, 3, "DataBit")))
+        portCfg.Parity = [Enum].Parse(GetType(clsPortConfig.enmParity), ReadTag(EditArr(strArgu, 3, "Parity")))
+        portCfg.StopBit(clsPortConfig.enmMode.Direct) = [Enum].Parse(GetType(clsPortConfig.enmStopBit), ReadTag(EditArr(strArgu, 3, "StopBit")))
+        portCfg.Flow(clsPortConfig.enmMode.Direct) = [Enum].Parse(GetType(clsPortConfig.enmFlow), ReadTag(EditArr(strArgu, 3, "Flow")))
+    End Sub
+    ''' <summary>
     ''' Clearing XmlResolver stops Load from fetching external DTDs or entities. Both port
     ''' configurations are created here so that SaveInitialFile has objects to read. The connection
     ''' type defaults to Serial.

@@ -64,6 +64,10 @@ Public Class clsPortConfig
     Public m_strReadEnd As String
     Public m_isAutoBaudRate As Boolean = False
     ''' <summary>
+    ''' The rates that frmSetup.ScanBaudRate walks for this frame format, one per enmBaudRate.
+    ''' </summary>
+    Public arrBaudrate() As enmBaudRate = CType([Enum].GetValues(GetType(enmBaudRate)), enmBaudRate())
+    ''' <summary>
     ''' Every new instance starts from the defaults in SetNewConfig.
     ''' </summary>
     Public Sub New()

@@ -118,7 +118,7 @@ Public Class frmSetup
         tmrClr.Enabled = True
 
     End Sub
-    Private Sub frmSetup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmSetup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         cmbCon.SelectedIndex = clsDataINI.enmTypCon.USB
         RefreshInitialControl()
     End Sub
@@ -127,9 +127,9 @@ Public Class frmSetup
         If chkAutoBaud.Checked Then
             ' Combo index equals enum value here, so the enum order must match the item lists
             ' ("8","7"; "None","Odd","Even"; "1","2"). Flow stays editable.
-            cmbDataBit.SelectedIndex = clsPortConfig.enmDataBit.Eight
-            cmbParity.SelectedIndex = clsPortConfig.enmParity.Disabled
-            cmbStopBit.SelectedIndex = clsPortConfig.enmStopBit.One
+            cmbDataBit.SelectedIndex = clsPortConfig.enmDataLength._8_Bits
+            cmbParity.SelectedIndex = clsPortConfig.enmParity.None
+            cmbStopBit.SelectedIndex = clsPortConfig.enmStopBit._1_Bits
 
 
             cmbBaudrate.Enabled = False
@@ -900,4 +900,160 @@ Public Class frmSetup
     Private Sub tmrTmOut_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrTmOut.Tick
         timeOutFlag = True
     End Sub
+    ''' <summary>
+    ''' port is the same object as dataINI.portUse, so frmMain's changes to its strSendEnd reach
+    ''' SendCommand. The scan tables hold one config per rate, fastest first, and one per frame
+    ''' format that the module takes.
+    ''' </summary>
+    Public Sub New(ByVal dataINI1 As clsDataINI)
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        dataINI = dataINI1
+        port = dataINI.portUse
+
+        Dim intRates As Integer = [Enum].GetValues(GetType(clsPortConfig.enmBaudRate)).Length
+        ReDim portBaud(intRates - 1)
+        For i As Integer = 0 To intRates - 1
+            portBaud(i) = New clsPortConfig
+            portBaud(i)(clsPortConfig.enmMode.Direct) = intRates - 1 - i
+        Next
+
+        ' Data bits, parity and stop bits; 8N1 and 7N1 first, as ScanBaudRate's last pass takes
+        ' the first two.
+        Dim strFormats() As String = {"8N1", "7N1", "8N2", "7N2", "8O1", "7O1", "8E1", "7E1"}
+        ReDim portDaPaSp(strFormats.Length - 1)
+        For i As Integer = 0 To strFormats.Length - 1
+            portDaPaSp(i) = New clsPortConfig
+            portDaPaSp(i).DataBit(clsPortConfig.enmMode.Device) = Integer.Parse(strFormats(i).Substring(0, 1))
+            portDaPaSp(i).Parity = "NOE".IndexOf(strFormats(i)(1))
+            portDaPaSp(i).StopBit(clsPortConfig.enmMode.Device) = Integer.Parse(strFormats(i).Substring(2))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The Serial tab as a new config. Combo indexes are Control-mode values.
+    ''' </summary>
+    Private Function GetPortCfgFromCTRL() As clsPortConfig
+        Dim portCTRL As New clsPortConfig
+        With portCTRL
+            .TMOut = Integer.Parse(txtTMOut.Text)
+            If cmbSrlComm.Text <> "" Then .Comm = Byte.Parse(cmbSrlComm.Text)
+            .Baudrate(clsPortConfig.enmMode.Control) = cmbBaudrate.SelectedIndex
+            .DataBit(clsPortConfig.enmMode.Control) = cmbDataBit.SelectedIndex
+            .Parity = cmbParity.SelectedIndex
+            .StopBit(clsPortConfig.enmMode.Control) = cmbStopBit.SelectedIndex
+            .Flow(clsPortConfig.enmMode.Control) = cmbFlow.SelectedIndex
+            .isAutoBaudRate = chkAutoBaud.Checked
+        End With
+        Return portCTRL
+    End Function
+
+    ''' <summary>
+    ''' The dialog into dataINI: the connection type, the Serial tab, and the USB port chosen,
+    ''' "COM4" giving Comm 4.
+    ''' </summary>
+    Private Function SaveInitialControl() As Boolean
+        Try
+            dataINI.TypCon = cmbCon.SelectedIndex
+            dataINI.Serial = GetPortCfgFromCTRL()
+            dataINI.USB.TMOut = dataINI.Serial.TMOut
+            If cmbSelect.Text <> "" Then
+                dataINI.USBComm = cmbSelect.Text
+                dataINI.USB.Comm = Byte.Parse(cmbSelect.Text.Substring(3))
+            End If
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' +ICF formats 1 to 6 of V.25ter as data bits, parity (P for odd or even) and stop bits.
+    ''' </summary>
+    Private Shared ReadOnly ICFFormat() As String = {"", "8N2", "8P1", "8N1", "7N2", "7P1", "7N1"}
+
+    ''' <summary>
+    ''' Takes the values of +IPR (0 is autobaud), +IFC (DCE by DTE, DTE by DCE: 0 none, 1 XON/XOFF,
+    ''' 2 RTS/CTS) and +ICF (format, parity: 0 odd, 1 even) into port and shows them in the Serial
+    ''' tab. False, with port untouched, on a value it can't take.
+    ''' </summary>
+    Private Function DisPlayControl(ByVal strIPR As String, ByVal strIFC As String, ByVal strICF As String) As Boolean
+        Try
+            Dim intRate As Integer = Integer.Parse(strIPR.Trim)
+            Dim arIFC() As String = strIFC.Trim.Split(","c)
+            Dim intFlow As Integer = Integer.Parse(arIFC(0))
+            Dim arICF() As String = strICF.Trim.Split(","c)
+            Dim strFormat As String = ICFFormat(Integer.Parse(arICF(0)))
+            Dim parity As clsPortConfig.enmParity = clsPortConfig.enmParity.None
+            If strFormat(1) = "P"c Then parity = Integer.Parse(arICF(1)) + 1
+
+            ' With autobaud the module follows the rate the port is at now. An unlisted rate leaves
+            ' the new config at its default, and is refused.
+            Dim intSpeed As Integer = If(intRate = 0, SerialPort1.BaudRate, intRate)
+            Dim portRead As New clsPortConfig
+            portRead(clsPortConfig.enmMode.Device) = intSpeed
+
+            If intFlow <> Integer.Parse(arIFC(1)) OrElse intFlow > 2 OrElse parity > clsPortConfig.enmParity.Even _
+                    OrElse portRead(clsPortConfig.enmMode.Device) <> intSpeed Then
+                ShowTssl("Error! Func DisPlayControl : Can't take " & strIPR & " / " & strIFC & " / " & strICF)
+                Return False
+            End If
+
+            port.isAutoBaudRate = (intRate = 0)
+            port(clsPortConfig.enmMode.Direct) = portRead(clsPortConfig.enmMode.Direct)
+            port.Flow(clsPortConfig.enmMode.Direct) = intFlow
+            port.DataBit(clsPortConfig.enmMode.Device) = Integer.Parse(strFormat.Substring(0, 1))
+            port.Parity = parity
+            port.StopBit(clsPortConfig.enmMode.Device) = Integer.Parse(strFormat.Substring(2))
+            RefreshCTRLfromPortcurrent()
+            Return True
+        Catch ex As Exception
+            ShowTssl("Error! Func DisPlayControl : " & ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes portCFG to the module on the open port with AT+IFC, AT+ICF and AT+IPR (0 for
+    ''' AutoBaudrate). The module answers OK at its old settings and then switches, so the port
+    ''' follows it after each OK. On success port holds the new settings.
+    ''' </summary>
+    Private Function SetModemConfig(ByVal portCFG As clsPortConfig) As Boolean
+        Dim strFrame As String = portCFG.DataBit(clsPortConfig.enmMode.Device).ToString & _
+            If(portCFG.Parity = clsPortConfig.enmParity.None, "N", "P") & portCFG.StopBit(clsPortConfig.enmMode.Device).ToString
+        Dim intFormat As Integer = Array.IndexOf(ICFFormat, strFrame)
+        If intFormat < 1 Then
+            MessageBox.Show("The module can't take this frame format.", "Write Config - " & frmMain.ProgramName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End If
+        Dim strFlow As String = portCFG.Flow(clsPortConfig.enmMode.Direct).ToString
+        Dim strCmds() As String = {"AT+IFC=" & strFlow & "," & strFlow, _
+                                   "AT+ICF=" & intFormat.ToString & If(portCFG.Parity = clsPortConfig.enmParity.None, "", "," & (portCFG.Parity - 1).ToString), _
+                                   "AT+IPR=" & If(portCFG.isAutoBaudRate, 0, portCFG(clsPortConfig.enmMode.Device)).ToString}
+        For i As Integer = 0 To strCmds.Length - 1
+            If Not SendCommand(strCmds(i), 1000).EndsWith(vbCrLf & "OK" & vbCrLf) Then
+                MessageBox.Show("Can not set " & strCmds(i) & ".", "Write Config - " & frmMain.ProgramName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return False
+            End If
+            Select Case i
+                Case 0
+                    SerialPort1.Handshake = portCFG.Flow(clsPortConfig.enmMode.Direct)
+                Case 1
+                    SerialPort1.DataBits = portCFG.DataBit(clsPortConfig.enmMode.Device)
+                    SerialPort1.Parity = portCFG.Parity
+                    SerialPort1.StopBits = portCFG.StopBit(clsPortConfig.enmMode.Device)
+                Case 2
+                    SerialPort1.BaudRate = portCFG(clsPortConfig.enmMode.Device)
+            End Select
+        Next
+        port.isAutoBaudRate = portCFG.isAutoBaudRate
+        port(clsPortConfig.enmMode.Direct) = portCFG(clsPortConfig.enmMode.Direct)
+        port.DataBit(clsPortConfig.enmMode.Direct) = portCFG.DataBit(clsPortConfig.enmMode.Direct)
+        port.Parity = portCFG.Parity
+        port.StopBit(clsPortConfig.enmMode.Direct) = portCFG.StopBit(clsPortConfig.enmMode.Direct)
+        port.Flow(clsPortConfig.enmMode.Direct) = portCFG.Flow(clsPortConfig.enmMode.Direct)
+        Return True
+    End Function
 End Class
