@@ -498,7 +498,7 @@ Public Class frmSetup
         If SerialPort1.IsOpen Then
             ' Drains bytes already waiting so an earlier late reply does not end up in this
             ' command's return value.
-            strRead = SerialPort1.ReadExisting()
+            strRead = If(SerialPort1.BytesToRead > 0, SerialPort1.ReadExisting(), "")
             SerialPort1.Write(strOut & port.strSendEnd)
             If strOut.Length > 100 Then
                 strRead = strOut.Substring(1, 100)
@@ -521,7 +521,7 @@ Public Class frmSetup
             ' next empty read starts it again from zero, so a reply that keeps arriving can run
             ' past the interval.
             While Not timeOutFlag
-                strRead = SerialPort1.ReadExisting()
+                strRead = If(SerialPort1.BytesToRead > 0, SerialPort1.ReadExisting(), "")
                 strReturn = strReturn & strRead
                 If strRead = "" Then
                     Timer1.Enabled = True
@@ -819,7 +819,7 @@ Public Class frmSetup
                     Return False
                 End If
                 strRespons = New String() {"OK", "CONNECT", "NO CARRIER", "BUSY", "NO ANSWER"}
-                strRead = SerialPort1.ReadExisting()
+                strRead = If(SerialPort1.BytesToRead > 0, SerialPort1.ReadExisting(), "")
                 ' The dial uses strSendEnd from the parameter, not port.strSendEnd.
                 SerialPort1.Write(strCmd & strSendEnd)
                 If strCmd.Length > 100 Then
@@ -841,7 +841,7 @@ Public Class frmSetup
                 ' Ends on idle timeout, on the main form's button being set back to "Dial Modem"
                 ' (user abort), or on a listed response.
                 While timeOutFlag = False AndAlso frmMain.btnDial.Text <> "Dial Modem"
-                    strRead = SerialPort1.ReadExisting()
+                    strRead = If(SerialPort1.BytesToRead > 0, SerialPort1.ReadExisting(), "")
                     strReadBack = strReadBack & strRead
 
                     If strRead = "" Then
