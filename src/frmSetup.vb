@@ -661,6 +661,8 @@ Public Class frmSetup
     End Sub
 
     Private Sub btnSend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSend.Click
+        ' The Debug tab talks to the module at the stored settings; the port stays open for it.
+        If Not SerialPort1.IsOpen Then OpenPort()
         SendCommand(txtSend.Text)
     End Sub
 

@@ -67,6 +67,16 @@ Public Class UI
         ctrl.GetType().GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctrl, {args})
     End Sub
 
+    ''' <summary>Runs act once, ms from now, from the message loop (as a user's click arrives).</summary>
+    Public Shared Sub After(ByVal ms As Integer, ByVal act As Action)
+        Dim t As New Windows.Forms.Timer With {.Interval = ms}
+        AddHandler t.Tick, Sub()
+                               t.Dispose()
+                               act()
+                           End Sub
+        t.Start()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         tmr.Stop()
         tmr.Dispose()

@@ -1,0 +1,134 @@
+Imports System.IO
+Imports ObroLix
+
+''' <summary>The main window's modem jobs, against the module stand-in on COM3.</summary>
+Public Class DialTests
+
+    ''' <summary>Starts the program on COM3 with the given site chosen.</summary>
+    Private Shared Function Started(ByVal site As String) As frmMain
+        Settings(Book("dial.xml", "Alpha:0812345", "Beta:555"), site, Sub(ini) ini.Serial.Comm = 3)
+        Dim f = MainForm()
+        f.Show()
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub DialASiteGoesOnline()
+        UI.Run(Sub()
+                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
+                       Dim f = Started("Alpha : 0812345")
+                       f.btnDial.PerformClick()
+                       Assert.Equal({"Modem Online!"}, ui.Messages)
+                       Assert.Equal("[Status : ONLine] - ObroLix", f.Text)
+                       Assert.Equal("Disconnect", f.btnDial.Text)
+                       Assert.False(f.btnSetup.Enabled)
+                       f.Dispose()
+                   End Using
+               End Sub)
+    End Sub
+
+    <Theory>
+    <InlineData("Beta : 555", "", "Dial modem fail." & vbCrLf & "Modem : " & vbCrLf & "BUSY" & vbCrLf)>
+    <InlineData("", "", "Please select site to dial modem.")>
+    <InlineData("Alpha : 0812345", "--no-sim", "SIM isn't Ready. Please check your SIM Card.")>
+    Public Sub DialRefusals(ByVal site As String, ByVal modemOption As String, ByVal message As String)
+        UI.Run(Sub()
+                   Using m As New StubModem("--dial-ms", "300", "--busy", "555", modemOption), ui As New UI
+                       Dim f = Started(site)
+                       f.btnDial.PerformClick()
+                       Assert.Equal({message}, ui.Messages)
+                       Assert.Equal("Dial Modem", f.btnDial.Text)
+                       Assert.True(f.btnSetup.Enabled)
+                       f.Dispose()
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AbortADialWithTheButton()
+        UI.Run(Sub()
+                   Using m As New StubModem("--dial-ms", "8000"), ui As New UI
+                       Dim f = Started("Alpha : 0812345")
+                       Dim seen As String = ""
+                       UI.After(2500, Sub()
+                                          seen = f.btnDial.Text
+                                          f.btnDial.PerformClick()
+                                      End Sub)
+                       f.btnDial.PerformClick()
+                       Assert.Equal("DisDial", seen)
+                       Assert.Equal({"Dial modem fail." & vbCrLf & "Abort by user"}, ui.Messages)
+                       Assert.Equal("Dial Modem", f.btnDial.Text)
+                       f.Dispose()
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DisconnectGoesOffline()
+        UI.Run(Sub()
+                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
+                       Dim f = Started("Alpha : 0812345")
+                       f.btnDial.PerformClick()
+                       UI.Wait(1500) ' the module takes "+++" only after a guard time of silence
+                       f.btnDial.PerformClick()
+                       Assert.Equal("[Status : OffLine] - ObroLix", f.Text)
+                       Assert.Equal("Dial Modem", f.btnDial.Text)
+                       Assert.True(f.btnSetup.Enabled)
+                       f.Dispose()
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReattachToACallLeftUp()
+        Using m As New StubModem("--dial-ms", "300")
+            UI.Run(Sub()
+                       Using ui As New UI
+                           Started("Alpha : 0812345").btnDial.PerformClick()
+                           Assert.Equal({"Modem Online!"}, ui.Messages)
+                           MainForm().Dispose()
+                       End Using
+                   End Sub)
+            UI.Run(Sub()
+                       Using ui As New UI
+                           Dim f = Started("Beta : 555")
+                           f.btnDial.PerformClick()
+                           Assert.Equal({"Modem status : OnLine" & vbCrLf & "Telephone Number : 0812345"}, ui.Messages)
+                           Assert.Equal("Alpha : 0812345", f.cmbDial.Text)
+                           Assert.Equal("[Status : ONLine] - ObroLix", f.Text)
+                           f.Dispose()
+                       End Using
+                   End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CarrierCheckShowsTheCarrierDetectLine()
+        UI.Run(Sub()
+                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
+                       Dim f = Started("Alpha : 0812345")
+                       UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
+                       f.btnDial.PerformClick()
+                       UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
+                       Assert.Equal({"False", "Modem Online!", "True"}, ui.Messages)
+                       f.Dispose()
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UninstallRunsMsiexecWithTheProductCode()
+        Dim log = Path.Combine(AppDir, "msiexec.log")
+        File.Delete(log)
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, "ObroLix.exe") & """ /u={1A2B-3C}") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("MSIEXEC_LOG") = log
+        Using p = Process.Start(psi)
+            Assert.True(p.WaitForExit(30000))
+        End Using
+        For i = 1 To 50
+            If File.Exists(log) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal("/x {1A2B-3C}", File.ReadAllText(log).Trim())
+    End Sub
+End Class
