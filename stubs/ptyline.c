@@ -3,7 +3,9 @@
  * Mono's SerialPort sets and reads DTR, RTS and carrier detect with TIOCMGET / TIOCMSET /
  * TIOCMBIS / TIOCMBIC, which a pty refuses. For a pty this answers them instead: the lines set
  * are kept per descriptor, and carrier detect is on while the modem stand-in's file
- * $MODEM_STUB_STATE/ptsN.cd (N the pty's number) holds "1". Every other ioctl goes to libc.
+ * $MODEM_STUB_STATE/ptsN.cd (N the pty's number) holds "1". A pty also keeps only 8 data bits
+ * and no parity, so the frame a program sets with tcsetattr is kept in ptsN.cflag, given back
+ * by tcgetattr, and read there by the stand-in. Everything else goes to libc.
  */
 #define _GNU_SOURCE
 #include <dlfcn.h>
@@ -12,6 +14,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <sys/ioctl.h>
+#include <termios.h>
 #include <unistd.h>
 
 static int lines[1024];
@@ -24,12 +27,17 @@ static int pty_number(int fd)
     return atoi(name + 9);
 }
 
-static int carrier(int pts)
+static FILE *state(int pts, const char *kind, const char *mode)
 {
     char path[512];
     const char *dir = getenv("MODEM_STUB_STATE");
-    snprintf(path, sizeof path, "%s/pts%d.cd", dir ? dir : "/tmp", pts);
-    FILE *f = fopen(path, "r");
+    snprintf(path, sizeof path, "%s/pts%d.%s", dir ? dir : "/tmp", pts, kind);
+    return fopen(path, mode);
+}
+
+static int carrier(int pts)
+{
+    FILE *f = state(pts, "cd", "r");
     int on = f && fgetc(f) == '1';
     if (f) fclose(f);
     return on ? TIOCM_CD : 0;
@@ -59,4 +67,42 @@ int ioctl(int fd, unsigned long request, ...)
         }
     }
     return real(fd, request, arg);
+}
+
+#define FRAME (CSIZE | PARENB | PARODD | CSTOPB | CBAUD)
+
+int tcsetattr(int fd, int action, const struct termios *t)
+{
+    static int (*real)(int, int, const struct termios *);
+    if (!real)
+        real = (int (*)(int, int, const struct termios *))dlsym(RTLD_NEXT, "tcsetattr");
+    int pts = pty_number(fd);
+    if (pts < 0)
+        return real(fd, action, t);
+    /* The pty takes only CS8 without PARENB (glibc then reports EINVAL), so it is given that. */
+    struct termios kept = *t;
+    kept.c_cflag = (kept.c_cflag & ~(CSIZE | PARENB)) | CS8;
+    int r = real(fd, action, &kept);
+    FILE *f = r == 0 ? state(pts, "cflag", "w") : NULL;
+    if (f) {
+        fprintf(f, "%u\n", (unsigned)t->c_cflag);
+        fclose(f);
+    }
+    return r;
+}
+
+int tcgetattr(int fd, struct termios *t)
+{
+    static int (*real)(int, struct termios *);
+    if (!real)
+        real = (int (*)(int, struct termios *))dlsym(RTLD_NEXT, "tcgetattr");
+    int r = real(fd, t), pts = pty_number(fd);
+    unsigned cflag;
+    FILE *f = r == 0 && pts >= 0 ? state(pts, "cflag", "r") : NULL;
+    if (f) {
+        if (fscanf(f, "%u", &cflag) == 1)
+            t->c_cflag = (t->c_cflag & ~FRAME) | (cflag & FRAME);
+        fclose(f);
+    }
+    return r;
 }

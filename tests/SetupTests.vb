@@ -5,7 +5,7 @@ Imports ObroLix
 Public Class SetupTests
 
     ''' <summary>Starts the program on the given settings and runs act inside its Setup dialog.</summary>
-    Private Shared Sub InSetup(ByVal ui As UI, ByVal edit As Action(Of clsDataINI), ByVal act As Action(Of frmSetup))
+    Friend Shared Sub InSetup(ByVal ui As UI, ByVal edit As Action(Of clsDataINI), ByVal act As Action(Of frmSetup))
         Settings(Book("setup.xml", "Alpha:111"), "", edit)
         Dim f = MainForm()
         f.Show()

@@ -32,8 +32,6 @@ Public Module Modem
     End Sub
     <DllImport("libc")> Private Function cfsetspeed(ByVal termios As Byte(), ByVal speed As UInteger) As Integer
     End Function
-    <DllImport("libc")> Private Function cfgetispeed(ByVal termios As Byte()) As UInteger
-    End Function
     <DllImport("libc")> Private Function symlink(ByVal target As String, ByVal link As String) As Integer
     End Function
     <DllImport("libc")> Private Function poll(<[In], Out> ByVal fds As PollFd(), ByVal nfds As UInteger, ByVal timeout As Integer) As Integer
@@ -48,7 +46,7 @@ Public Module Modem
 
     ' termios c_cflag bits and speed codes of Linux.
     Private Const CSIZE As UInteger = &O60, CS7 As UInteger = &O40, CSTOPB As UInteger = &O100
-    Private Const PARENB As UInteger = &O400, PARODD As UInteger = &O1000
+    Private Const PARENB As UInteger = &O400, PARODD As UInteger = &O1000, CBAUD As UInteger = &O10017
     Private ReadOnly Speeds As New Dictionary(Of UInteger, Integer) From {
         {7, 300}, {8, 600}, {9, 1200}, {11, 2400}, {12, 4800}, {13, 9600}, {14, 19200}, {15, 38400},
         {&O10001, 57600}, {&O10002, 115200}}
@@ -117,6 +115,7 @@ Public Module Modem
         Public ReadOnly Slave As String
         Private ReadOnly slaveFd As Integer
         Private ReadOnly carrierFile As String
+        Private ReadOnly frameFile As String
         Private echo As Boolean = True
         Private ipr As Integer = 115200
         Private icf() As Integer = {3, 3}
@@ -144,6 +143,8 @@ Public Module Modem
             tcsetattr(slaveFd, 0, t)
             carrierFile = IO.Path.Combine(StateDir, "pts" & Slave.Substring(9) & ".cd")
             SetCarrier(False)
+            frameFile = IO.Path.ChangeExtension(carrierFile, ".cflag")
+            IO.File.Delete(frameFile)
             IO.File.Delete(name)
             symlink(Slave, name)
         End Sub
@@ -156,9 +157,10 @@ Public Module Modem
         Private Function LineMatches() As Boolean
             Dim t(59) As Byte
             tcgetattr(slaveFd, t)
-            Dim cflag = BitConverter.ToUInt32(t, 8)
+            ' A pty keeps 8 data bits and no parity itself; stubs/ptyline.c keeps the program's frame.
+            Dim cflag = If(IO.File.Exists(frameFile), UInteger.Parse(IO.File.ReadAllText(frameFile)), BitConverter.ToUInt32(t, 8))
             Dim speed As Integer = 0
-            Speeds.TryGetValue(cfgetispeed(t), speed)
+            Speeds.TryGetValue(cflag And CBAUD, speed)
             Dim frame = If((cflag And CSIZE) = CS7, "7", "8") & If((cflag And PARENB) <> 0, "P", "N") & If((cflag And CSTOPB) <> 0, "2", "1")
             If (ipr <> 0 AndAlso speed <> ipr) OrElse frame <> Formats(icf(0)) Then Return False
             Return (cflag And PARENB) = 0 OrElse icf(1) = If((cflag And PARODD) <> 0, 0, 1)
