@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts the ZALDEDOR module stand-in (options as in Modem/Modem.vb, e.g. --busy 555) unless it
-# runs already, then ObroLix in the same folder, under Xvfb when there is no display. The stand-in
+# runs already, then ObroLix in the same folder (env.sh gives it Xvfb when there is no display). The stand-in
 # keeps running, and a call stays up, while the program is closed and started again.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
@@ -12,7 +12,7 @@ run() {
         nohup mono "$here/Modem/bin/Debug/net48/Modem.exe" "$@" > modem.log 2>&1 &
         sleep 2
     fi
-    if [ -n "${DISPLAY:-}" ]; then mono ObroLix.exe; else xvfb-run -a -s "-screen 0 1024x768x24" mono ObroLix.exe; fi
+    mono ObroLix.exe
 }
 export -f run
 export here
