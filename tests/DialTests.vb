@@ -12,18 +12,29 @@ Public Class DialTests
         Return f
     End Function
 
-    <Fact>
-    Public Sub DialASiteGoesOnline()
+    ''' <summary>
+    ''' Starts the module stand-in with options and the program on COM3 with site chosen, runs act
+    ''' on the main window with the recorder of its message boxes, and closes it.
+    ''' </summary>
+    Private Shared Sub OnCom3(ByVal site As String, ByVal options() As String, ByVal act As Action(Of frmMain, UI))
         UI.Run(Sub()
-                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
-                       Dim f = Started("Alpha : 0812345")
-                       f.btnDial.PerformClick()
-                       Assert.Equal({"Modem Online!"}, ui.Messages)
-                       Assert.Equal("[Status : ONLine] - ObroLix", f.Text)
-                       Assert.Equal("Disconnect", f.btnDial.Text)
-                       Assert.False(f.btnSetup.Enabled)
+                   Using m As New StubModem(options), ui As New UI
+                       Dim f = Started(site)
+                       act(f, ui)
                        f.Dispose()
                    End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DialASiteGoesOnline()
+        OnCom3("Alpha : 0812345", {"--dial-ms", "300"},
+               Sub(f, ui)
+                   f.btnDial.PerformClick()
+                   Assert.Equal({"Modem Online!"}, ui.Messages)
+                   Assert.Equal("[Status : ONLine] - ObroLix", f.Text)
+                   Assert.Equal("Disconnect", f.btnDial.Text)
+                   Assert.False(f.btnSetup.Enabled)
                End Sub)
     End Sub
 
@@ -32,50 +43,41 @@ Public Class DialTests
     <InlineData("", "", "Please select site to dial modem.")>
     <InlineData("Alpha : 0812345", "--no-sim", "SIM isn't Ready. Please check your SIM Card.")>
     Public Sub DialRefusals(ByVal site As String, ByVal modemOption As String, ByVal message As String)
-        UI.Run(Sub()
-                   Using m As New StubModem("--dial-ms", "300", "--busy", "555", modemOption), ui As New UI
-                       Dim f = Started(site)
-                       f.btnDial.PerformClick()
-                       Assert.Equal({message}, ui.Messages)
-                       Assert.Equal("Dial Modem", f.btnDial.Text)
-                       Assert.True(f.btnSetup.Enabled)
-                       f.Dispose()
-                   End Using
+        OnCom3(site, {"--dial-ms", "300", "--busy", "555", modemOption},
+               Sub(f, ui)
+                   f.btnDial.PerformClick()
+                   Assert.Equal({message}, ui.Messages)
+                   Assert.Equal("Dial Modem", f.btnDial.Text)
+                   Assert.True(f.btnSetup.Enabled)
                End Sub)
     End Sub
 
     <Fact>
     Public Sub AbortADialWithTheButton()
-        UI.Run(Sub()
-                   Using m As New StubModem("--dial-ms", "8000"), ui As New UI
-                       Dim f = Started("Alpha : 0812345")
-                       Dim seen As String = ""
-                       UI.After(2500, Sub()
-                                          seen = f.btnDial.Text
-                                          f.btnDial.PerformClick()
-                                      End Sub)
-                       f.btnDial.PerformClick()
-                       Assert.Equal("DisDial", seen)
-                       Assert.Equal({"Dial modem fail." & vbCrLf & "Abort by user"}, ui.Messages)
-                       Assert.Equal("Dial Modem", f.btnDial.Text)
-                       f.Dispose()
-                   End Using
+        OnCom3("Alpha : 0812345", {"--dial-ms", "8000"},
+               Sub(f, ui)
+                   Dim seen As String = ""
+                   UI.After(2500, Sub()
+                                      seen = f.btnDial.Text
+                                      f.btnDial.PerformClick()
+                                  End Sub)
+                   f.btnDial.PerformClick()
+                   Assert.Equal("DisDial", seen)
+                   Assert.Equal({"Dial modem fail." & vbCrLf & "Abort by user"}, ui.Messages)
+                   Assert.Equal("Dial Modem", f.btnDial.Text)
                End Sub)
     End Sub
 
     <Fact>
     Public Sub DisconnectGoesOffline()
-        UI.Run(Sub()
-                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
-                       Dim f = Started("Alpha : 0812345")
-                       f.btnDial.PerformClick()
-                       UI.Wait(1500) ' the module takes "+++" only after a guard time of silence
-                       f.btnDial.PerformClick()
-                       Assert.Equal("[Status : OffLine] - ObroLix", f.Text)
-                       Assert.Equal("Dial Modem", f.btnDial.Text)
-                       Assert.True(f.btnSetup.Enabled)
-                       f.Dispose()
-                   End Using
+        OnCom3("Alpha : 0812345", {"--dial-ms", "300"},
+               Sub(f, ui)
+                   f.btnDial.PerformClick()
+                   UI.Wait(1500) ' the module takes "+++" only after a guard time of silence
+                   f.btnDial.PerformClick()
+                   Assert.Equal("[Status : OffLine] - ObroLix", f.Text)
+                   Assert.Equal("Dial Modem", f.btnDial.Text)
+                   Assert.True(f.btnSetup.Enabled)
                End Sub)
     End Sub
 
@@ -104,15 +106,12 @@ Public Class DialTests
 
     <Fact>
     Public Sub CarrierCheckShowsTheCarrierDetectLine()
-        UI.Run(Sub()
-                   Using m As New StubModem("--dial-ms", "300"), ui As New UI
-                       Dim f = Started("Alpha : 0812345")
-                       UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
-                       f.btnDial.PerformClick()
-                       UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
-                       Assert.Equal({"False", "Modem Online!", "True"}, ui.Messages)
-                       f.Dispose()
-                   End Using
+        OnCom3("Alpha : 0812345", {"--dial-ms", "300"},
+               Sub(f, ui)
+                   UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
+                   f.btnDial.PerformClick()
+                   UI.Raise(f.Label2, "OnClick", EventArgs.Empty)
+                   Assert.Equal({"False", "Modem Online!", "True"}, ui.Messages)
                End Sub)
     End Sub
 
