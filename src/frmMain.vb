@@ -327,7 +327,11 @@ Public Class frmMain
     End Sub
 
     Private Sub Label2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label2.Click
-        frmSetup1.OpenPort()
+        If Not frmSetup1.OpenPort() Then
+            MessageBox.Show("Can't open port.", "Carrier Detect - " & ProgramName, _
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
         MessageBox.Show(frmSetup1.SerialPort1.CDHolding.ToString)
         frmSetup1.ClosePort()
     End Sub

@@ -35,6 +35,7 @@ Public Class frmSetup
                 ' OpenPortToScanComm, for example "COM3" becomes "3".
                 cmbSrlComm.Items.Add(regKeySerial.GetValue(strValueName).ToString.Substring(3))
             Next
+            regKeySerial.Close()
             If cmbSrlComm.Items.Contains(dataINI.Serial.Comm.ToString) Then
                 cmbSrlComm.Text = dataINI.Serial.Comm.ToString
             Else
@@ -373,7 +374,10 @@ Public Class frmSetup
             ' Close errors are swallowed so callers can always call this before reopening.
             If SerialPort1.IsOpen Then SerialPort1.Close()
         Catch ex As Exception
-            If SerialPort1.IsOpen Then SerialPort1.Close()
+            Try
+                If SerialPort1.IsOpen Then SerialPort1.Close()
+            Catch
+            End Try
         End Try
     End Sub
 
@@ -501,7 +505,7 @@ Public Class frmSetup
             strRead = If(SerialPort1.BytesToRead > 0, SerialPort1.ReadExisting(), "")
             SerialPort1.Write(strOut & port.strSendEnd)
             If strOut.Length > 100 Then
-                strRead = strOut.Substring(1, 100)
+                strRead = strOut.Substring(0, 100)
             Else
                 strRead = strOut
             End If
@@ -597,6 +601,7 @@ Public Class frmSetup
 
             Return True
         Catch ex As Exception
+            ShowTssl("Error! Func RefreshInitialControl : " & ex.Message)
             Return False
         End Try
     End Function
@@ -825,7 +830,7 @@ Public Class frmSetup
                 ' The dial uses strSendEnd from the parameter, not port.strSendEnd.
                 SerialPort1.Write(strCmd & strSendEnd)
                 If strCmd.Length > 100 Then
-                    strRead = strCmd.Substring(1, 100)
+                    strRead = strCmd.Substring(0, 100)
                 Else
                     strRead = strCmd
                 End If

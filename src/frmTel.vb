@@ -122,11 +122,12 @@ Public Class frmTel
     End Sub
 
     Private Sub tsmiAddSite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiAddSite.Click
-        Dim frmSiteAdd1 As New frmSiteAdd
-        ' The tree is rebuilt only when the dialog returns OK.
-        If frmSiteAdd1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Me.FillTrvBkm()
-        End If
+        Using frmSiteAdd1 As New frmSiteAdd
+            ' The tree is rebuilt only when the dialog returns OK.
+            If frmSiteAdd1.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Me.FillTrvBkm()
+            End If
+        End Using
     End Sub
 
     Private Sub tsmiDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiDel.Click
