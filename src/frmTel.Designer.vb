@@ -38,7 +38,7 @@ Partial Class frmTel
         Me.tsmiDel = New System.Windows.Forms.ToolStripMenuItem
         Me.tsmiClear = New System.Windows.Forms.ToolStripMenuItem
         Me.sfdl1 = New System.Windows.Forms.SaveFileDialog
-        Me.ToolStripStatusLabel2 = New System.Windows.Forms.StatusStrip
+        Me.StatusStrip1 = New System.Windows.Forms.StatusStrip
         Me.ToolStripStatusLabel3 = New System.Windows.Forms.ToolStripStatusLabel
         Me.tmrClr = New System.Windows.Forms.Timer(Me.components)
         Me.spcBkm.Panel1.SuspendLayout()
@@ -48,7 +48,7 @@ Partial Class frmTel
         Me.spcBkm1.Panel2.SuspendLayout()
         Me.spcBkm1.SuspendLayout()
         Me.ctmsBkm.SuspendLayout()
-        Me.ToolStripStatusLabel2.SuspendLayout()
+        Me.StatusStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'spcBkm
@@ -230,15 +230,15 @@ Partial Class frmTel
         '
         Me.sfdl1.FileName = "*.xml"
         '
-        'ToolStripStatusLabel2
+        'StatusStrip1
         '
-        Me.ToolStripStatusLabel2.AutoSize = False
-        Me.ToolStripStatusLabel2.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel3})
-        Me.ToolStripStatusLabel2.Location = New System.Drawing.Point(0, 372)
-        Me.ToolStripStatusLabel2.Name = "ToolStripStatusLabel2"
-        Me.ToolStripStatusLabel2.Size = New System.Drawing.Size(490, 22)
-        Me.ToolStripStatusLabel2.TabIndex = 58
-        Me.ToolStripStatusLabel2.Text = "StatusStrip1"
+        Me.StatusStrip1.AutoSize = False
+        Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel3})
+        Me.StatusStrip1.Location = New System.Drawing.Point(0, 372)
+        Me.StatusStrip1.Name = "StatusStrip1"
+        Me.StatusStrip1.Size = New System.Drawing.Size(490, 22)
+        Me.StatusStrip1.TabIndex = 58
+        Me.StatusStrip1.Text = "StatusStrip1"
         '
         'ToolStripStatusLabel3
         '
@@ -254,7 +254,7 @@ Partial Class frmTel
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(490, 394)
-        Me.Controls.Add(Me.ToolStripStatusLabel2)
+        Me.Controls.Add(Me.StatusStrip1)
         Me.Controls.Add(Me.spcBkm)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
@@ -270,8 +270,8 @@ Partial Class frmTel
         Me.spcBkm1.Panel2.ResumeLayout(False)
         Me.spcBkm1.ResumeLayout(False)
         Me.ctmsBkm.ResumeLayout(False)
-        Me.ToolStripStatusLabel2.ResumeLayout(False)
-        Me.ToolStripStatusLabel2.PerformLayout()
+        Me.StatusStrip1.ResumeLayout(False)
+        Me.StatusStrip1.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
@@ -288,7 +288,7 @@ Partial Class frmTel
     Friend WithEvents tsmiClear As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents imlICO As System.Windows.Forms.ImageList
     Friend WithEvents sfdl1 As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents ToolStripStatusLabel2 As System.Windows.Forms.StatusStrip
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
     Friend WithEvents ToolStripStatusLabel3 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents tmrClr As System.Windows.Forms.Timer
     Friend WithEvents spcBkm1 As System.Windows.Forms.SplitContainer
