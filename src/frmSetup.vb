@@ -11,9 +11,9 @@ Public Class frmSetup
         ' clicking it.
         tbcCon.SelectedIndex = cmbCon.SelectedIndex
         Select Case cmbCon.SelectedIndex
-            Case 0
+            Case clsDataINI.enmTypCon.USB
                 RefreshCmbUSB()
-            Case 1
+            Case clsDataINI.enmTypCon.Serial
                 RefreshCmbSerial()
         End Select
     End Sub
@@ -673,7 +673,7 @@ Public Class frmSetup
 
     Private Sub txtSend_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSend.KeyPress
         Select Case Asc(e.KeyChar)
-            Case 13
+            Case Keys.Enter
                 btnSend_Click(Nothing, Nothing)
         End Select
 
@@ -781,9 +781,9 @@ Public Class frmSetup
         pnlBase.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Select Case cmbCon.SelectedIndex
-            Case 0
+            Case clsDataINI.enmTypCon.USB
                 TestUSBPort()
-            Case 1
+            Case clsDataINI.enmTypCon.Serial
                 TestSerialPort()
         End Select
     End Sub

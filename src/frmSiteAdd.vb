@@ -57,8 +57,8 @@ Public Class frmSiteAdd
     Private Sub txtTel_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtTel.KeyPress
         Dim key As Integer = Asc(e.KeyChar)
 
-        If key = 8 Then Exit Sub
-        ' Only the digits 0 to 9 and backspace (8) get through; any other key becomes Chr(0) and
+        If key = Keys.Back Then Exit Sub
+        ' Only the digits 0 to 9 and backspace get through; any other key becomes Chr(0) and
         ' is dropped.
         If (key < 48 Or key > 57) Then
             e.KeyChar = Chr(0)

@@ -157,8 +157,8 @@ Public Class frmTel
 
     Private Sub txtDesPath_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtDesPath.KeyPress
         Dim uKeyAscii As Integer = Asc(e.KeyChar)
-        ' 13 is Enter. An empty path is ignored.
-        If uKeyAscii = 13 Then
+        ' An empty path is ignored.
+        If uKeyAscii = Keys.Enter Then
             If Me.txtDesPath.Text <> "" Then
                 Call OpenFile()
             End If
