@@ -182,7 +182,7 @@ Public Class clsPortConfig
             Select Case Mode
                 Case enmMode.Control, enmMode.Direct
                     '//  Access Internal Db
-                    m_BaudRate = CInt(Value)
+                    m_BaudRate = Value
 
                 ' An unlisted speed such as 2400 is ignored and keeps the previous rate. Control
                 ' and Direct store any integer unchecked.
@@ -191,17 +191,17 @@ Public Class clsPortConfig
 
                     Select Case Value
                         Case 4800
-                            m_BaudRate = CInt(enmBaudRate._4800)
+                            m_BaudRate = enmBaudRate._4800
                         Case 9600
-                            m_BaudRate = CInt(enmBaudRate._9600)
+                            m_BaudRate = enmBaudRate._9600
                         Case 19200
-                            m_BaudRate = CInt(enmBaudRate._19200)
+                            m_BaudRate = enmBaudRate._19200
                         Case 38400
-                            m_BaudRate = CInt(enmBaudRate._38400)
+                            m_BaudRate = enmBaudRate._38400
                         Case 57600
-                            m_BaudRate = CInt(enmBaudRate._57600)
+                            m_BaudRate = enmBaudRate._57600
                         Case 115200
-                            m_BaudRate = CInt(enmBaudRate._115200)
+                            m_BaudRate = enmBaudRate._115200
                     End Select
             End Select
         End Set
@@ -225,14 +225,14 @@ Public Class clsPortConfig
             Select Case Mode
                 Case enmMode.Control, enmMode.Direct
                     '//  Access Internal Db (Detail)
-                    m_DataBit = CInt(Value)
+                    m_DataBit = Value
                 Case enmMode.Device
                     '//  Access Device
                     Select Case Value
                         Case 8
-                            m_DataBit = CInt(enmDataLength._8_Bits)
+                            m_DataBit = enmDataLength._8_Bits
                         Case 7
-                            m_DataBit = CInt(enmDataLength._7_Bits)
+                            m_DataBit = enmDataLength._7_Bits
                     End Select
             End Select
 
@@ -244,7 +244,7 @@ Public Class clsPortConfig
             Return m_Parity
         End Get
         Set(ByVal Value As enmParity)
-            m_Parity = CInt(Value)
+            m_Parity = Value
         End Set
     End Property
     '//  -------------------------------------------------------------------------
@@ -262,9 +262,9 @@ Public Class clsPortConfig
         Set(ByVal Value As Integer)
             Select Case Mode
                 Case enmMode.Control, enmMode.Direct
-                    m_StopBit = CInt(Value)
+                    m_StopBit = Value
                 Case enmMode.Device
-                    m_StopBit = CInt(Value) - 1
+                    m_StopBit = Value - 1
             End Select
         End Set
     End Property
@@ -301,7 +301,7 @@ Public Class clsPortConfig
                     End Select
 
                 Case enmMode.Direct, enmMode.Device
-                    m_Flow = CInt(Value)
+                    m_Flow = Value
 
             End Select
         End Set
