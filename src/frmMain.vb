@@ -81,12 +81,11 @@ Public Class frmMain
     Private Sub ChkStateModem()
         dataINI.portUse.strSendEnd = ""
         ' strSendEnd is cleared so "+++" goes out with no carriage return after it. It is set back
-        ' to CR before any AT command. Only the reply to the second "+++" is kept, and it is
-        ' overwritten next.
-        Dim strResponse As String = frmSetup1.SendCommand("+++", 3000)
-        strResponse = frmSetup1.SendCommand("+++", 3000)
+        ' to CR before any AT command. The replies to "+++" are not read.
+        frmSetup1.SendCommand("+++", 3000)
+        frmSetup1.SendCommand("+++", 3000)
         dataINI.portUse.strSendEnd = ControlChars.Cr
-        strResponse = frmSetup1.SendCommand("at+clcc", 5000)
+        Dim strResponse As String = frmSetup1.SendCommand("at+clcc", 5000)
         Dim arTmp() As String
         Dim intPos As Integer
         Dim iState As enmModemState
@@ -263,10 +262,9 @@ Public Class frmMain
         ' This escapes to command mode without a CR, then hangs up with ATH. It returns True only
         ' when the reply ends in OK.
         dataINI.portUse.strSendEnd = ""
-        Dim strResponse As String
-        strResponse = frmSetup1.SendCommand("+++", 3000)
+        frmSetup1.SendCommand("+++", 3000)
         dataINI.portUse.strSendEnd = ControlChars.Cr
-        strResponse = frmSetup1.SendCommand("ath", 5000)
+        Dim strResponse As String = frmSetup1.SendCommand("ath", 5000)
         If strResponse.EndsWith(ControlChars.CrLf & "OK" & ControlChars.CrLf) Then
             Return True
         Else

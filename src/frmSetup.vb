@@ -179,7 +179,7 @@ Public Class frmSetup
                 .ClosePort()
                 .SerialPort1.PortName = "COM" & port.Comm.ToString
                 .Timer1.Interval = port.TMOut
-                .SerialPort1.BaudRate = port.Baudrate(clsPortConfig.enmMode.Device)
+                .SerialPort1.BaudRate = port.BaudRate(clsPortConfig.enmMode.Device)
                 .SerialPort1.DataBits = port.DataBit(clsPortConfig.enmMode.Device)
                 .SerialPort1.Parity = port.Parity
                 .SerialPort1.StopBits = port.StopBit(clsPortConfig.enmMode.Device)
@@ -194,13 +194,12 @@ Public Class frmSetup
         End Try
     End Function
     Private Function OpenSerialPort(ByVal clsPortCFG As clsPortConfig) As Boolean
-        If OpenPortToScanComm(clsPortCFG.Baudrate(clsPortConfig.enmMode.Device), clsPortCFG) = False Then
+        If OpenPortToScanComm(clsPortCFG.BaudRate(clsPortConfig.enmMode.Device), clsPortCFG) = False Then
             MessageBox.Show("Can not open port.", "Information - " & frmMain.ProgramName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             ShowTssl("Can't Open port")
             Return False
         End If
-        Dim strReadBack As String
-        strReadBack = SendCommand("at")
+        SendCommand("at")
 
         ' True means only that the port opened. The "at" reply is logged but not checked.
         Return True
@@ -211,7 +210,7 @@ Public Class frmSetup
         With port
             txtTMOut.Text = .TMOut.ToString
             ' Control mode values are combo indexes, not line values.
-            cmbBaudrate.SelectedIndex = .Baudrate(clsPortConfig.enmMode.Control)
+            cmbBaudrate.SelectedIndex = .BaudRate(clsPortConfig.enmMode.Control)
             cmbDataBit.SelectedIndex = .DataBit(clsPortConfig.enmMode.Control)
             cmbParity.SelectedIndex = .Parity
             cmbStopBit.SelectedIndex = .StopBit(clsPortConfig.enmMode.Control)
@@ -576,16 +575,14 @@ Public Class frmSetup
 
     Private Function RefreshInitialControl() As Boolean
         Try
-            Dim dataINIuse As clsDataINI
-            dataINIuse = Me.dataINI
             'Refresh TypeCon
-            Me.cmbCon.SelectedIndex = dataINIuse.TypCon
+            Me.cmbCon.SelectedIndex = Me.dataINI.TypCon
 
             'Refresh Serial
-            With dataINIuse.Serial
+            With Me.dataINI.Serial
 
                 Me.txtTMOut.Text = .TMOut.ToString
-                Me.cmbBaudrate.SelectedIndex = .Baudrate(clsPortConfig.enmMode.Control)
+                Me.cmbBaudrate.SelectedIndex = .BaudRate(clsPortConfig.enmMode.Control)
 
                 Me.cmbDataBit.SelectedIndex = .DataBit(clsPortConfig.enmMode.Control)
                 Me.cmbParity.SelectedIndex = .Parity
@@ -947,7 +944,7 @@ Public Class frmSetup
         With portCTRL
             .TMOut = Integer.Parse(txtTMOut.Text)
             If cmbSrlComm.Text <> "" Then .Comm = Byte.Parse(cmbSrlComm.Text)
-            .Baudrate(clsPortConfig.enmMode.Control) = cmbBaudrate.SelectedIndex
+            .BaudRate(clsPortConfig.enmMode.Control) = cmbBaudrate.SelectedIndex
             .DataBit(clsPortConfig.enmMode.Control) = cmbDataBit.SelectedIndex
             .Parity = cmbParity.SelectedIndex
             .StopBit(clsPortConfig.enmMode.Control) = cmbStopBit.SelectedIndex
